@@ -313,7 +313,7 @@
 	Public Property AllowAdjustmentBounds() As Boolean
 		Get
             Const bLock As Boolean = True
-            Return mStartTimeMax = Nothing And mEndTimeMin = Nothing
+            Return Not (mStartTimeMax = Nothing And mEndTimeMin = Nothing)
         End Get
         Set(ByVal Value As Boolean)
             Const bLock As Boolean = True

@@ -516,11 +516,11 @@ Imports System.ComponentModel
     ''' The shorter overloads default to no tool tip and to appending after the current last row.
     ''' </summary>
     Public Function AddRow(ByVal RowKey As String, ByVal Caption As String) As Boolean
-        AddRow(RowKey, Caption, "")
+        Return AddRow(RowKey, Caption, "")
     End Function
 
     Public Function AddRow(ByVal RowKey As String, ByVal Caption As String, ByVal [ToolTip] As String) As Boolean
-        AddRow(RowKey, Caption, [ToolTip], mRowCount + 1)
+        Return AddRow(RowKey, Caption, [ToolTip], mRowCount + 1)
     End Function
 
     Public Function AddRow(ByVal RowKey As String, ByVal Caption As String, ByVal [ToolTip] As String, ByVal RowNo As Integer) As Boolean
@@ -533,15 +533,15 @@ Imports System.ComponentModel
         RowCtrl.Text = Caption
         RowCtrl.BackColor = mRowBackColor
         RowCtrl.ForeColor = mRowForeColor
-        AddRow(RowKey, RowCtrl, [ToolTip], RowNo)
+        Return AddRow(RowKey, RowCtrl, [ToolTip], RowNo)
     End Function
 
     Public Function AddRow(ByVal RowKey As String, ByVal ControlObject As Control) As Boolean
-        AddRow(RowKey, ControlObject, "")
+        Return AddRow(RowKey, ControlObject, "")
     End Function
 
     Public Function AddRow(ByVal RowKey As String, ByVal ControlObject As Control, ByVal [ToolTip] As String) As Boolean
-        AddRow(RowKey, ControlObject, [ToolTip], mRowCount + 1)
+        Return AddRow(RowKey, ControlObject, [ToolTip], mRowCount + 1)
     End Function
 
     Public Function AddRow(ByVal RowKey As String, ByVal ControlObject As Control, ByVal [ToolTip] As String, ByVal RowNo As Integer) As Boolean
@@ -601,10 +601,11 @@ Imports System.ComponentModel
 
         'add row to row viewer
         RowView.Controls.Add(ControlObject)
+        Return True
     End Function
 
     Public Function RemoveRow(ByVal RowKey As String) As Boolean
-        Return RemoveRow(mRows.Item(RowKey))
+        Return RemoveRow(CType(mRows.Item(RowKey), Control))
     End Function
 
     Public Function RemoveRow(ByVal RowCtrl As Control) As Boolean
@@ -821,7 +822,7 @@ Imports System.ComponentModel
     End Function
 
     Public Function AddItem(ByVal RowKey As String, ByVal ItemKey As String, ByVal StartTime As Date, ByVal EndTime As Date, ByVal ControlObject As Control) As Boolean
-        AddItem(RowKey, ItemKey, StartTime, EndTime, ControlObject, "")
+        Return AddItem(RowKey, ItemKey, StartTime, EndTime, ControlObject, "")
     End Function
 
     Public Function AddItem(ByVal RowKey As String, ByVal ItemKey As String, ByVal StartTime As Date, ByVal EndTime As Date, ByVal ControlObject As Control, ByVal [ToolTip] As String) As Boolean
