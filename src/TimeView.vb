@@ -1850,18 +1850,18 @@ Imports System.ComponentModel
                     Return PreciseDateAdd
                 End If
 
-                ' Adds the whole periods left after reaching the next month start. CInt rounds to
-                ' the nearest integer, so a remainder above one half adds one month too many and
-                ' leaves a negative remainder. Example: 16 Jan 2001 + 1.5 first reaches 1 Feb with
-                ' 0.9839 left; that rounds to 1, landing on 1 Mar with -0.0161 left.
-                PreciseDateAdd = DateAdd(DateInterval.Month, CInt(Number), PreciseDateAdd)
-                Number -= CType(Number, Integer)   ' remove the whole month
+                ' Adds the whole periods left after reaching the month start. Math.Floor leaves a
+                ' remainder from 0 to 1, also backwards, so it lies in the month reached. Example:
+                ' 16 Jan 2001 + 1.5 first reaches 1 Feb with 0.9839 left, which stays in February;
+                ' 1 Mar - 0.5 steps back to 1 Feb with 0.5 left.
+                PreciseDateAdd = DateAdd(DateInterval.Month, Math.Floor(Number), PreciseDateAdd)
+                Number -= Math.Floor(Number)   ' remove the whole month
                 ' add remaining month part in seconds
                 month = DateTime.DaysInMonth(PreciseDateAdd.Year, _
                    PreciseDateAdd.Month) * 86400
-                ' The leftover fraction, which may be negative, is converted using the length of
-                ' the month now reached. Continuing the example: -0.0161 × 31 days is -43,200
-                ' seconds, so the result is 28 Feb 2001 12:00.
+                ' The leftover fraction is converted using the length of the month now reached.
+                ' Continuing the example: 0.9839 × 28 days is 2,380,181 seconds, so the result is
+                ' 28 Feb 2001 13:09:41.
                 PreciseDateAdd = DateAdd(DateInterval.Second, CInt(Number * month), PreciseDateAdd)
 
             Case DateInterval.Quarter
@@ -1896,11 +1896,11 @@ Imports System.ComponentModel
                     Return PreciseDateAdd
                 End If
 
-                ' Whole quarters are added after moving to the next quarter start. The leftover
-                ' fraction, which can be negative after CInt rounding, is scaled by the length of
-                ' the quarter reached.
-                PreciseDateAdd = DateAdd(DateInterval.Quarter, CInt(Number), PreciseDateAdd)
-                Number -= CType(Number, Integer)
+                ' Whole quarters are added after moving to the quarter start. The leftover
+                ' fraction, from 0 to 1 after Math.Floor, is scaled by the length of the quarter
+                ' reached.
+                PreciseDateAdd = DateAdd(DateInterval.Quarter, Math.Floor(Number), PreciseDateAdd)
+                Number -= Math.Floor(Number)
                 quarter = DatePart(DateInterval.Quarter, PreciseDateAdd)
 
                 month1 = DateTime.DaysInMonth(PreciseDateAdd.Year, ((quarter - 1) * 3) + 1) * 86400
@@ -1929,10 +1929,10 @@ Imports System.ComponentModel
                     Return PreciseDateAdd
                 End If
 
-                ' Whole years are added after reaching the next 1 January. The leftover fraction
+                ' Whole years are added after reaching 1 January. The leftover fraction
                 ' is scaled by the new year's length, so it changes when that year is a leap year.
-                PreciseDateAdd = DateAdd(DateInterval.Year, CInt(Number), PreciseDateAdd)
-                Number -= CType(Number, Integer)
+                PreciseDateAdd = DateAdd(DateInterval.Year, Math.Floor(Number), PreciseDateAdd)
+                Number -= Math.Floor(Number)
                 month = IIf(DateTime.IsLeapYear(PreciseDateAdd.Year), 366, 365) * 86400
                 PreciseDateAdd = DateAdd(DateInterval.Second, CInt(Number * month), PreciseDateAdd)
         End Select
