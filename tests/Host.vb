@@ -68,6 +68,13 @@ Friend Class Host
         Return CType(View.ItemControl(ItemKey), TimeBar)
     End Function
 
+    ''' <summary>Adds row a and in it bar x from 01:00 to 03:00.</summary>
+    Public Function OneBar() As TimeBar
+        View.AddRow("a", "A")
+        View.AddItem("a", "x", At(1), At(3))
+        Return Bar("x")
+    End Function
+
     ''' <summary>Hours after the view's default StartTime, 1 Jan 2001 00:00.</summary>
     Public Shared Function At(ByVal Hours As Double) As Date
         Return #1/1/2001#.AddHours(Hours)

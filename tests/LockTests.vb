@@ -1,18 +1,12 @@
 ''' <summary>
 ''' Locking and unlocking a bar by right clicks: on a handle for its times, on its caption for its
-''' row. Bar x runs from 01:00 to 02:00 in row a.
+''' row. Bar x is Host.OneBar's.
 ''' </summary>
 Public Class LockTests
 
-    Private Shared Function Setup(ByVal H As Host) As TimeBar
-        H.View.AddRow("a", "A")
-        H.View.AddItem("a", "x", Host.At(1), Host.At(2))
-        Return H.Bar("x")
-    End Function
-
     <Fact> Public Sub RightClicksLockAndUnlockWithoutPasswords()
         Using H As New Host
-            Dim X As TimeBar = Setup(H)
+            Dim X As TimeBar = H.OneBar()
             H.View.AllowLockPassword = False
             Host.RightClick(Host.Part(X, "LeftHandle"))
             Assert.Equal("Locked", X.AdjustmentLock)
@@ -35,7 +29,7 @@ Public Class LockTests
 
     <Fact> Public Sub APasswordLocksAndIsAskedForAgainUntilItMatches()
         Using H As New Host
-            Dim X As TimeBar = Setup(H)
+            Dim X As TimeBar = H.OneBar()
             H.Answers.Enqueue("secret")
             Host.RightClick(Host.Part(X, "LeftHandle"))
             Assert.Equal("secret", X.AdjustmentLock)
@@ -63,7 +57,7 @@ Public Class LockTests
 
     <Fact> Public Sub AllowOverrideOffersTheOldPasswordOnUnlock()
         Using H As New Host
-            Dim X As TimeBar = Setup(H)
+            Dim X As TimeBar = H.OneBar()
             X.MovementLock = "secret"
             H.Answers.Enqueue(Host.KeepDefault)
             Host.RightClick(Host.Part(X, "MsgBar"))
@@ -81,7 +75,7 @@ Public Class LockTests
 
     <Fact> Public Sub LockingCanBeCancelledAndLimitedByAllowLocking()
         Using H As New Host
-            Dim X As TimeBar = Setup(H)
+            Dim X As TimeBar = H.OneBar()
             H.View.AllowLockPassword = False
             H.Cancels.Add("ItemBeforeAdjustmentLock")
             Host.RightClick(Host.Part(X, "LeftHandle"))

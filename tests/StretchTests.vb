@@ -1,17 +1,11 @@
 ''' <summary>
-''' Stretching a bar by its handles. Bar x runs from 01:00 to 03:00 in row a; an hour is 100 pixels.
+''' Stretching a bar by its handles. Bar x is Host.OneBar's, from 01:00 to 03:00; an hour is 100 pixels.
 ''' </summary>
 Public Class StretchTests
 
-    Private Shared Function Setup(ByVal H As Host) As TimeBar
-        H.View.AddRow("a", "A")
-        H.View.AddItem("a", "x", Host.At(1), Host.At(3))
-        Return H.Bar("x")
-    End Function
-
     <Fact> Public Sub HandlesStretchTheStartAndTheEnd()
         Using H As New Host
-            Dim X As TimeBar = Setup(H)
+            Dim X As TimeBar = H.OneBar()
             Host.Drag(Host.Part(X, "LeftHandle"), -50, 0)
             Assert.Equal({Host.At(0.5), Host.At(3)}, {X.StartTime, X.EndTime})
             Assert.Equal({50, 250}, {X.Left, X.Width})
@@ -23,7 +17,7 @@ Public Class StretchTests
 
     <Fact> Public Sub StartTimeMaxAndEndTimeMinHoldTheHandles()
         Using H As New Host
-            Dim X As TimeBar = Setup(H)
+            Dim X As TimeBar = H.OneBar()
             Assert.True(X.AllowAdjustmentBounds)
             Host.Drag(Host.Part(X, "LeftHandle"), 50, 0)
             Host.Drag(Host.Part(X, "RightHandle"), -50, 0)
@@ -44,7 +38,7 @@ Public Class StretchTests
 
     <Fact> Public Sub AHandleStaysWhenItsStretchIsCancelledLockedOrNotAllowed()
         Using H As New Host
-            Dim X As TimeBar = Setup(H)
+            Dim X As TimeBar = H.OneBar()
             Dim Stays = Sub()
                             Host.Drag(Host.Part(X, "RightHandle"), 50, 0)
                             Assert.Equal(Host.At(3), X.EndTime)
