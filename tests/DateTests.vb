@@ -3,8 +3,14 @@
 ''' PreciseDateCeiling.
 ''' </summary>
 Public Class DateTests
+    Implements IDisposable
 
-    Private ReadOnly V As New TimeView
+    Private ReadOnly H As New Host
+    Private ReadOnly V As TimeView = H.View
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        H.Dispose()
+    End Sub
 
     <Fact> Public Sub FixedIntervalsAddAndMeasureByTheirLengthInSeconds()
         Dim Start As Date = #1/3/2001 10:30:00 AM#

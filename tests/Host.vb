@@ -1,5 +1,6 @@
 Imports System.Linq.Expressions
 Imports System.Reflection
+Imports System.Runtime.InteropServices
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -22,6 +23,22 @@ Friend Class Host
     Public Const KeepDefault As String = vbNullChar
     Private ReadOnly Answered As New List(Of Form)
     Private WithEvents Watch As New Timer
+
+    <DllImport("libX11.so.6")> Private Shared Function XOpenDisplay(ByVal Name As IntPtr) As IntPtr
+    End Function
+
+    <DllImport("libX11.so.6")> Private Shared Function XCloseDisplay(ByVal Display As IntPtr) As Integer
+    End Function
+
+    ''' <summary>
+    ''' Opens and closes one plain X connection before Windows Forms opens its own: under Xvfb,
+    ''' Mono's Windows Forms now and then fails to open the display when its connection is the
+    ''' server's first.
+    ''' </summary>
+    Shared Sub New()
+        Dim Display As IntPtr = XOpenDisplay(IntPtr.Zero)
+        If Display <> IntPtr.Zero Then XCloseDisplay(Display)
+    End Sub
 
     Public Sub New()
         Size = New Size(800, 300)
