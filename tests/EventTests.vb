@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>
 ''' Events that reach the host: drag and drop onto the panels, clicks and mouse events from rows,
 ''' items and the time scale, and scrolling.
@@ -9,9 +7,9 @@ Public Class EventTests
     ''' <summary>Raises a drag event on a panel with the pointer at a point of that panel.</summary>
     Private Shared Sub DragOnto(ByVal Panel As Control, ByVal Kind As String, ByVal At As Point)
         Dim Screen As Point = Panel.PointToScreen(At)
-        Dim Args As Object = New DragEventArgs(New DataObject("text"), 0, Screen.X, Screen.Y, DragDropEffects.Copy, DragDropEffects.Copy)
+        Dim Args As EventArgs = New DragEventArgs(New DataObject("text"), 0, Screen.X, Screen.Y, DragDropEffects.Copy, DragDropEffects.Copy)
         If Kind = "DragLeave" Then Args = EventArgs.Empty
-        GetType(Control).GetMethod("On" & Kind, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Panel, New Object() {Args})
+        Host.Raise(Panel, Kind, Args)
     End Sub
 
     <Fact> Public Sub DragsOntoTheItemPanelCarryTheRowAndTimeUnderThePointer()

@@ -125,12 +125,15 @@ Friend Class Host
     End Sub
 
     ''' <summary>
-    ''' Raises a mouse event (MouseDown, MouseMove or MouseUp) on a control through its own
-    ''' protected handler, as the message loop does for a real pointer.
+    ''' Raises an event (Click, MouseDown, DragDrop, ...) on a control through its own protected
+    ''' handler, as the message loop does for a real pointer.
     ''' </summary>
-    Public Shared Sub Mouse(ByVal Target As Control, ByVal Kind As String, ByVal Button As MouseButtons, ByVal X As Integer, ByVal Y As Integer)
-        Dim Args As New MouseEventArgs(Button, 1, X, Y, 0)
+    Public Shared Sub Raise(ByVal Target As Control, ByVal Kind As String, ByVal Args As EventArgs)
         GetType(Control).GetMethod("On" & Kind, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Target, New Object() {Args})
+    End Sub
+
+    Public Shared Sub Mouse(ByVal Target As Control, ByVal Kind As String, ByVal Button As MouseButtons, ByVal X As Integer, ByVal Y As Integer)
+        Raise(Target, Kind, New MouseEventArgs(Button, 1, X, Y, 0))
     End Sub
 
     ''' <summary>
@@ -156,7 +159,7 @@ Friend Class Host
     End Function
 
     Public Shared Sub ClickOn(ByVal Target As Control)
-        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Target, New Object() {EventArgs.Empty})
+        Raise(Target, "Click", EventArgs.Empty)
     End Sub
 
 End Class
