@@ -874,7 +874,7 @@ Imports System.ComponentModel
 
     Public Function RemoveItem(ByVal ItemCtrl As Control) As Boolean
         If Not (ItemCtrl Is Nothing) Then
-            RemoveItem(ItemCtrl.Name)
+            Return RemoveItem(ItemCtrl.Name)
         End If
     End Function
 
@@ -884,6 +884,7 @@ Imports System.ComponentModel
             If (mItems.ContainsKey(ItemKey)) Then
                 ItemView.Controls.Remove(mItems(ItemKey))
                 mItems.Remove(ItemKey)
+                Return True
             End If
         End With
     End Function
@@ -1171,8 +1172,16 @@ Imports System.ComponentModel
             Return mRowHeight
         End Get
         Set(ByVal Value As Integer)
+            ' Rows and items keep their row numbers: each Top moves to the same row at the new height.
+            For Each ctrl As Control In RowView.Controls
+                ctrl.Top = CInt(Int(ctrl.Top / mRowHeight) * Value)
+            Next
+            For Each ctrl As Control In ItemView.Controls
+                ctrl.Top = CInt(Int(ctrl.Top / mRowHeight) * Value)
+            Next
             mRowHeight = Value
             If mInitialized Then
+                UpdateViewHeight()
                 DrawRowView()
                 DrawItemView()
             End If

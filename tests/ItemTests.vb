@@ -47,9 +47,9 @@ Public Class ItemTests
             V.AddItem("a", "x", Host.At(1), Host.At(2))
             V.AddItem("a", "y", Host.At(3), Host.At(4))
             V.AddItem("a", "z", Host.At(5), Host.At(6), New Button())
-            V.RemoveItem("x")
-            V.RemoveItem(V.ItemControl("z"))
-            V.RemoveItem("unknown")
+            Assert.True(V.RemoveItem("x"))
+            Assert.True(V.RemoveItem(V.ItemControl("z")))
+            Assert.False(V.RemoveItem("unknown"))
             Assert.Equal({False, True, False}, {V.ItemKeyExists("x"), V.ItemKeyExists("y"), V.ItemKeyExists("z")})
             Assert.Single(V.ItemControls)
 

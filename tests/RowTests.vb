@@ -16,6 +16,11 @@ Public Class RowTests
             Assert.Equal("AddRow: Duplicate row key value specified.", V.ErrorMsg)
             Assert.Equal("B", V.RowControl("b").Text)
             Assert.Equal(3, V.RowCount)
+
+            V.RowHeight = 200
+            Assert.Equal({2, 3, 3}, {V.RowNo("b"), V.RowNo("c"), V.ItemRowNo("job")})
+            V.ItemScrollPosition = New Point(0, 1000)
+            Assert.True(V.ItemScrollPosition.Y > 0)
         End Using
     End Sub
 
