@@ -442,6 +442,7 @@
 		End Get
 		Set(ByVal Value As BarPinState)
 			mPinState = Value
+			Dim OldImage As Image = MsgBar.Image
 			' The icon uses MsgBar's ForeColor at the time it is set. A later color change shows
 			' only after PinState changes again.
 			Select Case mPinState
@@ -459,6 +460,8 @@
                     PinMapGraphics.DrawLine(PinMapPen, 3, 0, 3, 6)
                     PinMapGraphics.DrawLine(PinMapPen, 0, 3, 2, 3)
                     PinMapGraphics.Save()
+                    PinMapGraphics.Dispose()
+                    PinMapPen.Dispose()
                     MsgBar.Image = PinMapBitmap
                 Case BarPinState.Down
                     Dim PinMapPen As New Pen(MsgBar.ForeColor)
@@ -472,8 +475,11 @@
                     PinMapGraphics.DrawLine(PinMapPen, 0, 5, 6, 5)
                     PinMapGraphics.DrawLine(PinMapPen, 3, 6, 3, 8)
                     PinMapGraphics.Save()
+                    PinMapGraphics.Dispose()
+                    PinMapPen.Dispose()
                     MsgBar.Image = PinMapBitmap
             End Select
+			If Not OldImage Is Nothing Then OldImage.Dispose()
 		End Set
 	End Property
 	

@@ -1130,8 +1130,12 @@ Imports System.ComponentModel
                 g.DrawLine(p, 0, bmp.Height - 1, bmp.Width, bmp.Height - 1)
             End If
             g.Save()
+            Dim OldBmp As Image = .RowView.BackgroundImage
             .RowView.BackgroundImage = bmp
+            If Not OldBmp Is Nothing Then OldBmp.Dispose()
         End With
+        p.Dispose()
+        g.Dispose()
     End Sub
 
     <CategoryAttribute("Row View"), Browsable(True), Description("Specifies whether the end user can adjust the vertical row width with a splitter."), DefaultValue(CType(True, Boolean))> Public Property AllowViewSplitter() As Boolean
@@ -1321,7 +1325,13 @@ Imports System.ComponentModel
         End If
 
         g.Save()
+        Dim OldBmp As Image = ItemView.BackgroundImage
         ItemView.BackgroundImage = bmp
+        If Not OldBmp Is Nothing Then OldBmp.Dispose()
+        pi.Dispose()
+        pt.Dispose()
+        pr.Dispose()
+        g.Dispose()
     End Sub
 
     <CategoryAttribute("Item View"), Browsable(True), Description("Returns the current left-most time in view.")> Public ReadOnly Property ItemViewStartTime() As Date
@@ -1578,6 +1588,10 @@ Imports System.ComponentModel
                 Next
             Next
         End With
+        sf.Dispose()
+        br.Dispose()
+        p.Dispose()
+        g.Dispose()
     End Sub
 
     <CategoryAttribute("Horizontal Time Bar"), Browsable(True), Description("Specifies the starting time of the view."), DefaultValue(GetType(System.DateTime), "1/1/01"), RefreshProperties(RefreshProperties.All)> Public Property StartTime() As Date
