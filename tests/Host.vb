@@ -27,17 +27,13 @@ Friend Class Host
     <DllImport("libX11.so.6")> Private Shared Function XOpenDisplay(ByVal Name As IntPtr) As IntPtr
     End Function
 
-    <DllImport("libX11.so.6")> Private Shared Function XCloseDisplay(ByVal Display As IntPtr) As Integer
-    End Function
-
     ''' <summary>
-    ''' Opens and closes one plain X connection before Windows Forms opens its own: under Xvfb,
-    ''' Mono's Windows Forms now and then fails to open the display when its connection is the
-    ''' server's first.
+    ''' Opens one plain X connection before Windows Forms opens its own and holds it while the tests
+    ''' run: Xvfb resets each time its last client leaves, and a connection opened during the reset
+    ''' fails, so Mono's Windows Forms would now and then find no display.
     ''' </summary>
     Shared Sub New()
-        Dim Display As IntPtr = XOpenDisplay(IntPtr.Zero)
-        If Display <> IntPtr.Zero Then XCloseDisplay(Display)
+        XOpenDisplay(IntPtr.Zero)
     End Sub
 
     Public Sub New()
