@@ -1178,10 +1178,10 @@ Imports System.ComponentModel
         Set(ByVal Value As Integer)
             ' Rows and items keep their row numbers: each Top moves to the same row at the new height.
             For Each ctrl As Control In RowView.Controls
-                ctrl.Top = CInt(Int(ctrl.Top / mRowHeight) * Value)
+                ctrl.Top = (RowNo(ctrl.Top) - 1) * Value
             Next
             For Each ctrl As Control In ItemView.Controls
-                ctrl.Top = CInt(Int(ctrl.Top / mRowHeight) * Value)
+                ctrl.Top = (RowNo(ctrl.Top) - 1) * Value
             Next
             mRowHeight = Value
             If mInitialized Then
