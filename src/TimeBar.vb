@@ -8,7 +8,7 @@
 		
         ' Must run before BackgroundImage is set, since the pattern images are Nothing until
         ' built.
-        LoadPatters()
+        LoadPatterns()
 		'Setting BackgroundImage here does not work in the designer which is why its done in code
 		Me.BackgroundImage = PatternSmallDots
 	End Sub
@@ -69,7 +69,7 @@
     ''' Builds the shared 5x5 pattern tiles once for all bars. One bitmap is redrawn and cloned for
     ''' each pattern, so each Clear is needed to wipe the previous drawing.
     ''' </summary>
-    Private Sub LoadPatters()
+    Private Sub LoadPatterns()
         If PatternSolid Is Nothing Then
             Dim PatternBitmap As Bitmap
             Dim PatternGraphics As Graphics
@@ -125,7 +125,7 @@
         End If
     End Sub
 	
-	Private Sub TripBar_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Enter
+	Private Sub TimeBar_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Enter
 		' Brings the focused bar above any bars it overlaps.
 		Me.BringToFront()
 		Dim ItemFont As New Font(Me.Font, FontStyle.Bold)
@@ -698,11 +698,11 @@
         End If
     End Sub
 	
-	Private Sub TripBarMsg_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MsgBar.MouseDown
+	Private Sub MsgBar_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MsgBar.MouseDown
 		' Shifts MsgBar coordinates by its offset inside the bar, so listeners get positions like
 		' those from TimeBar_MouseDown.
-		Dim EventArgs As New System.Windows.Forms.MouseEventArgs(e.Button, e.Clicks, e.X + MsgBar.Left + 1, e.Y + MsgBar.Top + 1, e.Delta)
-		mTimeView.RaiseItemMouseDown(Me, EventArgs)
+		Dim BarMouseArgs As New System.Windows.Forms.MouseEventArgs(e.Button, e.Clicks, e.X + MsgBar.Left + 1, e.Y + MsgBar.Top + 1, e.Delta)
+		mTimeView.RaiseItemMouseDown(Me, BarMouseArgs)
 		LeftHandle.Focus()
 		mRemXCoor = -1
 		mRemYCoor = -1
@@ -727,9 +727,9 @@
         End Select
     End Sub
 	
-	Private Sub TripBarMsg_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MsgBar.MouseMove
-		Dim EventArgs As New System.Windows.Forms.MouseEventArgs(e.Button, e.Clicks, e.X + MsgBar.Left + 1, e.Y + MsgBar.Top + 1, e.Delta)
-		mTimeView.RaiseItemMouseMove(Me, EventArgs)
+	Private Sub MsgBar_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MsgBar.MouseMove
+		Dim BarMouseArgs As New System.Windows.Forms.MouseEventArgs(e.Button, e.Clicks, e.X + MsgBar.Left + 1, e.Y + MsgBar.Top + 1, e.Delta)
+		mTimeView.RaiseItemMouseMove(Me, BarMouseArgs)
 		If Not mRemXCoor = -1 Or Not mRemYCoor = -1 Then
 			Dim NewLoc As New Point()
 			NewLoc = Me.Location
@@ -752,9 +752,9 @@
 		End If
 	End Sub
 	
-	Private Sub TripBarMsg_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MsgBar.MouseUp
-		Dim EventArgs As New System.Windows.Forms.MouseEventArgs(e.Button, e.Clicks, e.X + MsgBar.Left + 1, e.Y + MsgBar.Top + 1, e.Delta)
-		mTimeView.RaiseItemMouseUp(Me, EventArgs)
+	Private Sub MsgBar_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MsgBar.MouseUp
+		Dim BarMouseArgs As New System.Windows.Forms.MouseEventArgs(e.Button, e.Clicks, e.X + MsgBar.Left + 1, e.Y + MsgBar.Top + 1, e.Delta)
+		mTimeView.RaiseItemMouseUp(Me, BarMouseArgs)
 		If Not mRemXCoor = -1 Or Not mRemYCoor = -1 Then
 			mRemXCoor = -1
 			mRemYCoor = -1

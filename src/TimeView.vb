@@ -1027,7 +1027,7 @@ Imports System.ComponentModel
 
 #Region " Item View Resizing Event Handlers "
 
-    Private Sub View_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles ItemView.Paint
+    Private Sub ItemView_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles ItemView.Paint
         DrawTimeBar()
         ' Keeps the row labels vertically level with the scrolled items. AutoScrollPosition.Y is
         ' zero or negative. Example: scrolled down 40, RowView.Top is ItemViewPort.Top - 40.
@@ -1529,7 +1529,7 @@ Imports System.ComponentModel
         Dim sCaption As String
         Dim iStartInterval, iEndInterval As Integer
         Dim Time As Date
-        Dim iStart As Integer
+        Dim iTickHeight As Integer
         sf.Alignment = Drawing.StringAlignment.Center
 
         With Me
@@ -1570,13 +1570,13 @@ Imports System.ComponentModel
                 ' ticks are 3, the middle tick is 7 and other even ticks are 5. Example for 4
                 ' ticks: 3, 7, 3. For 8 ticks: 3, 5, 3, 7, 3, 5, 3.
                 If (mIntervalTicks Mod 2 <> 0) Then
-                    iStart = 3
+                    iTickHeight = 3
                 ElseIf (inc Mod 2 <> 0) Then
-                    iStart = 3
+                    iTickHeight = 3
                 ElseIf (inc = mIntervalTicks / 2) Then
-                    iStart = 7
+                    iTickHeight = 7
                 Else
-                    iStart = 5
+                    iTickHeight = 5
                 End If
 
                 'draw each tick mark across item view width
@@ -1584,7 +1584,7 @@ Imports System.ComponentModel
                     ' Ticks are counted leftwards from each interval line, so tick inc sits inc
                     ' tick widths before the line. All ticks end at y = 16.
                     x = mFirstIntervalXCoor - (inc * mIntervalTickWidth) + (iC * mIntervalWidth) + ItemViewPort.AutoScrollPosition.X
-                    g.DrawLine(p, x, 16 - iStart, x, 16) 'draw a tick mark
+                    g.DrawLine(p, x, 16 - iTickHeight, x, 16) 'draw a tick mark
                 Next
             Next
         End With
