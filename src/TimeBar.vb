@@ -138,7 +138,6 @@
     End Sub
     
     Public Overrides Sub Refresh()
-		Const bLock As Boolean = True
         ' Pixels are intervals from the view start, times ticks per interval, times pixels per
         ' tick. For 2.5 intervals, 4 ticks and a tick width of 10, Left is 100.
         Me.Left = mTimeView.PreciseDateDiff(mTimeView.DateInterval, mTimeView.StartTime, mStartTime) * mTimeView.IntervalTicks * mTimeView.IntervalTickWidth
@@ -177,7 +176,7 @@
             If (mAllowLocking = BarLocking.Adjustments Or mAllowLocking = BarLocking.Both) And mAdjustmentLock <> "" Then
                 ' With AutoCheck off, the handle's checked look follows the lock only here. It
                 ' shows checked only when locking of adjustments is allowed.
-                If LeftHandle.Checked <> bLock Then
+                If Not LeftHandle.Checked Then
                     LeftHandle.Checked = True
                 End If
             Else
@@ -185,9 +184,9 @@
                     LeftHandle.Checked = False
                 End If
             End If
-            ' bLock is True, so the first Case whose expression is True wins. A set lock shows the
-            ' default cursor even when editing is allowed.
-            Select Case bLock
+            ' The first Case whose expression is True wins. A set lock shows the default cursor
+            ' even when editing is allowed.
+            Select Case True
                 Case mAdjustmentLock <> ""
                     LeftHandle.Cursor = Cursors.Default
                 Case mTimeView.AllowEditing
@@ -204,7 +203,7 @@
 		If mAllowAdjustment = BarAdjustment.EndTime Or mAllowAdjustment = BarAdjustment.Both Then
 			RightHandle.Visible = True
             If (mAllowLocking = BarLocking.Adjustments Or mAllowLocking = BarLocking.Both) And mAdjustmentLock <> "" Then
-                If RightHandle.Checked <> bLock Then
+                If Not RightHandle.Checked Then
                     RightHandle.Checked = True
                 End If
             Else
@@ -212,7 +211,7 @@
                     RightHandle.Checked = False
                 End If
             End If
-            Select Case bLock
+            Select Case True
                 Case mAdjustmentLock <> ""
                     RightHandle.Cursor = Cursors.Default
                 Case mTimeView.AllowEditing
@@ -312,14 +311,12 @@
 	
 	Public Property AllowAdjustmentBounds() As Boolean
 		Get
-            Const bLock As Boolean = True
             Return Not (mStartTimeMax = Nothing And mEndTimeMin = Nothing)
         End Get
         Set(ByVal Value As Boolean)
-            Const bLock As Boolean = True
             ' True fills only missing bounds with the current start and end, so the fixed part
             ' starts as the whole bar. False clears both.
-            If Value = bLock Then
+            If Value Then
                 If mStartTimeMax = Nothing Then mStartTimeMax = mStartTime
                 If mEndTimeMin = Nothing Then mEndTimeMin = mEndTime
             Else
@@ -484,7 +481,6 @@
 	End Property
 	
 	Public Sub HandleAdjustmentLock(ByVal Lock As Boolean)
-		Const bLock As Boolean = True
         If mTimeView.AllowEditing And mAllowAdjustment <> BarAdjustment.None And (mAllowLocking = BarLocking.Adjustments Or mAllowLocking = BarLocking.Both) Then
             eCancelArgs.Cancel = False
             mTimeView.RaiseItemBeforeAdjustmentLock(Me, eCancelArgs)
@@ -495,7 +491,7 @@
                 Dim sOldPass As String = mAdjustmentLock
                 Dim sNewPass As String = mAdjustmentLock
                 If mTimeView.AllowLockPassword Then
-                    If Lock = bLock Then
+                    If Lock Then
                         sPrompt = "To lock this bar's times , please enter a password below:" & vbCrLf & vbCrLf & "Note: This password will be required later for unlocking."
                         ' InputBox returns "" on Cancel. An empty answer equals the empty old
                         ' value, so nothing changes and no event is raised.
@@ -539,7 +535,6 @@
     End Sub
 	
 	Public Sub HandleMovementLock(ByVal Lock As Boolean)
-		Const bLock As Boolean = True
         If mTimeView.AllowEditing And mAllowMovement <> BarMovement.None And (mAllowLocking = BarLocking.Movements Or mAllowLocking = BarLocking.Both) Then
             eCancelArgs.Cancel = False
             mTimeView.RaiseItemBeforeMovementLock(Me, eCancelArgs)
@@ -549,7 +544,7 @@
                 Dim sOldPass As String = mMovementLock
                 Dim sNewPass As String = mMovementLock
                 If mTimeView.AllowLockPassword Then
-                    If Lock = bLock Then
+                    If Lock Then
                         sPrompt = "To lock this bar's row, please enter a password below:" & vbCrLf & vbCrLf & "Note: This password will be required later for unlocking."
                         sNewPass = InputBox(sPrompt, , "Password")
                     Else
@@ -638,7 +633,7 @@
             Else
                 ' This is the reverse of Refresh. Left 100 with 4 ticks of 10 pixels gives 2.5
                 ' intervals after the view's StartTime.
-                mStartTime = mTimeView.PreciseDateAdd(mTimeView.DateInterval, CDbl(Me.Left) / CDbl(mTimeView.IntervalTickWidth * mTimeView.IntervalTicks), mTimeView.StartTime)
+                mStartTime = mTimeView.PreciseDateAdd(mTimeView.DateInterval, Me.Left / (mTimeView.IntervalTickWidth * mTimeView.IntervalTicks), mTimeView.StartTime)
                 mTimeView.RaiseItemAfterAdjustment(Me, eArgs)
             End If
             ' An accepted bar is also redrawn from its new time, so its edges settle on whole
@@ -674,7 +669,7 @@
                 XDiff = Math.Max(XDiff, MsgBar.Width + MsgBar.Left - Me.Width)
             End If
             ' Keeps the bar at least one handle wide.
-            XDiff = Math.Max(XDiff, 0 - Me.Width + LeftHandle.Width)
+            XDiff = Math.Max(XDiff, LeftHandle.Width - Me.Width)
             MsgBar.Visible = False
             Me.Width += XDiff
             MsgBar.Visible = True
@@ -691,7 +686,7 @@
             If Not sCheckVacancy = "" Then
                 Beep()
             Else
-                mEndTime = mTimeView.PreciseDateAdd(mTimeView.DateInterval, CDbl(Me.Left + Me.Width) / CDbl(mTimeView.IntervalTickWidth * mTimeView.IntervalTicks), mTimeView.StartTime)
+                mEndTime = mTimeView.PreciseDateAdd(mTimeView.DateInterval, (Me.Left + Me.Width) / (mTimeView.IntervalTickWidth * mTimeView.IntervalTicks), mTimeView.StartTime)
                 mTimeView.RaiseItemAfterAdjustment(Me, eArgs)
             End If
             Me.Refresh()
@@ -731,8 +726,7 @@
 		Dim BarMouseArgs As New System.Windows.Forms.MouseEventArgs(e.Button, e.Clicks, e.X + MsgBar.Left + 1, e.Y + MsgBar.Top + 1, e.Delta)
 		mTimeView.RaiseItemMouseMove(Me, BarMouseArgs)
 		If Not mRemXCoor = -1 Or Not mRemYCoor = -1 Then
-			Dim NewLoc As New Point()
-			NewLoc = Me.Location
+			Dim NewLoc As Point = Me.Location
 			If mRemXCoor <> -1 Then
 				' MsgBar moves with the bar, so this adds only the step since the last move.
 				NewLoc.X += (e.X - mRemXCoor)
@@ -771,15 +765,15 @@
 			Else
                 ' Start and end both come from pixels, so the duration becomes the bar width
                 ' converted back to time.
-                mStartTime = mTimeView.PreciseDateAdd(mTimeView.DateInterval, CDbl(Me.Left) / CDbl(mTimeView.IntervalTickWidth * mTimeView.IntervalTicks), mTimeView.StartTime)
-                mEndTime = mTimeView.PreciseDateAdd(mTimeView.DateInterval, CDbl(Me.Left + Me.Width) / CDbl(mTimeView.IntervalTickWidth * mTimeView.IntervalTicks), mTimeView.StartTime)
+                mStartTime = mTimeView.PreciseDateAdd(mTimeView.DateInterval, Me.Left / (mTimeView.IntervalTickWidth * mTimeView.IntervalTicks), mTimeView.StartTime)
+                mEndTime = mTimeView.PreciseDateAdd(mTimeView.DateInterval, (Me.Left + Me.Width) / (mTimeView.IntervalTickWidth * mTimeView.IntervalTicks), mTimeView.StartTime)
                 ' Bounds are read back from MsgBar's place, so they shift with the bar and keep
                 ' their offset from start and end. Only bounds that are set are moved.
                 If Not mStartTimeMax = Nothing Then
-                    mStartTimeMax = mTimeView.PreciseDateAdd(mTimeView.DateInterval, CDbl(Me.Left + MsgBar.Left) / CDbl(mTimeView.IntervalTickWidth * mTimeView.IntervalTicks), mTimeView.StartTime)
+                    mStartTimeMax = mTimeView.PreciseDateAdd(mTimeView.DateInterval, (Me.Left + MsgBar.Left) / (mTimeView.IntervalTickWidth * mTimeView.IntervalTicks), mTimeView.StartTime)
                 End If
                 If Not mEndTimeMin = Nothing Then
-                    mEndTimeMin = mTimeView.PreciseDateAdd(mTimeView.DateInterval, CDbl(Me.Left + MsgBar.Left + MsgBar.Width) / CDbl(mTimeView.IntervalTickWidth * mTimeView.IntervalTicks), mTimeView.StartTime)
+                    mEndTimeMin = mTimeView.PreciseDateAdd(mTimeView.DateInterval, (Me.Left + MsgBar.Left + MsgBar.Width) / (mTimeView.IntervalTickWidth * mTimeView.IntervalTicks), mTimeView.StartTime)
                 End If
                 mRowKey = mTimeView.ItemRowKey(Me)
                 mTimeView.RaiseItemAfterMovement(Me, eArgs)

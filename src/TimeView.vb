@@ -1031,7 +1031,7 @@ Imports System.ComponentModel
         DrawTimeBar()
         ' Keeps the row labels vertically level with the scrolled items. AutoScrollPosition.Y is
         ' zero or negative. Example: scrolled down 40, RowView.Top is ItemViewPort.Top - 40.
-        RowView.Top = CInt(ItemViewPort.AutoScrollPosition.Y + ItemViewPort.Top)
+        RowView.Top = ItemViewPort.AutoScrollPosition.Y + ItemViewPort.Top
         ' Raised on every ItemView repaint, not only after scrolling. X and Y are the raw
         ' AutoScrollPosition values, zero or negative.
         RaiseEvent Scrolled(ItemViewPort.AutoScrollPosition.X, ItemViewPort.AutoScrollPosition.Y)
@@ -1079,7 +1079,7 @@ Imports System.ComponentModel
         End Get
     End Property
 
-    <Description("Specifies whether this control's time bars can be edited."), DefaultValue(CType(True, Boolean)), CategoryAttribute("Behavior"), Browsable(True)> Public Property AllowEditing() As Boolean
+    <Description("Specifies whether this control's time bars can be edited."), DefaultValue(True), CategoryAttribute("Behavior"), Browsable(True)> Public Property AllowEditing() As Boolean
         Get
             AllowEditing = mAllowEditing
         End Get
@@ -1088,7 +1088,7 @@ Imports System.ComponentModel
         End Set
     End Property
 
-    <Description("Specifies whether this control's restrictions can be overridden."), DefaultValue(CType(False, Boolean)), Browsable(True), CategoryAttribute("Behavior")> Public Property AllowOverride() As Boolean
+    <Description("Specifies whether this control's restrictions can be overridden."), DefaultValue(False), Browsable(True), CategoryAttribute("Behavior")> Public Property AllowOverride() As Boolean
         Get
             Return mAllowOverride
         End Get
@@ -1097,7 +1097,7 @@ Imports System.ComponentModel
         End Set
     End Property
 
-    <Description("Specifies whether the time bar controls snap to row while dragging."), DefaultValue(CType(False, Boolean)), Browsable(True), CategoryAttribute("Behavior")> Public Property SnapToRow() As Boolean
+    <Description("Specifies whether the time bar controls snap to row while dragging."), DefaultValue(False), Browsable(True), CategoryAttribute("Behavior")> Public Property SnapToRow() As Boolean
         Get
             Return mSnapToRow
         End Get
@@ -1106,7 +1106,7 @@ Imports System.ComponentModel
         End Set
     End Property
 
-    <Description("Specifies whether the item controls are locked with a password."), DefaultValue(CType(True, Boolean)), Browsable(True), CategoryAttribute("Behavior")> Public Property AllowLockPassword() As Boolean
+    <Description("Specifies whether the item controls are locked with a password."), DefaultValue(True), Browsable(True), CategoryAttribute("Behavior")> Public Property AllowLockPassword() As Boolean
         Get
             Return mAllowLockPassword
         End Get
@@ -1138,7 +1138,7 @@ Imports System.ComponentModel
         g.Dispose()
     End Sub
 
-    <CategoryAttribute("Row View"), Browsable(True), Description("Specifies whether the end user can adjust the vertical row width with a splitter."), DefaultValue(CType(True, Boolean))> Public Property AllowViewSplitter() As Boolean
+    <CategoryAttribute("Row View"), Browsable(True), Description("Specifies whether the end user can adjust the vertical row width with a splitter."), DefaultValue(True)> Public Property AllowViewSplitter() As Boolean
         Get
             Return ViewSplitter.Enabled
         End Get
@@ -1147,7 +1147,7 @@ Imports System.ComponentModel
         End Set
     End Property
 
-    <CategoryAttribute("Row View"), Browsable(True), Description("Specifies the number of rows to display."), DefaultValue(CType(0, Integer))> Public Property RowCount() As Integer
+    <CategoryAttribute("Row View"), Browsable(True), Description("Specifies the number of rows to display."), DefaultValue(0)> Public Property RowCount() As Integer
         Get
             Return mRowCount
         End Get
@@ -1162,7 +1162,7 @@ Imports System.ComponentModel
         End Set
     End Property
 
-    <CategoryAttribute("Row View"), Browsable(True), Description("Specifies the width of the vertical bar."), DefaultValue(CType(50, Integer))> Public Property RowViewWidth() As Integer
+    <CategoryAttribute("Row View"), Browsable(True), Description("Specifies the width of the vertical bar."), DefaultValue(50)> Public Property RowViewWidth() As Integer
         Get
             Return RowViewPort.Width
         End Get
@@ -1171,7 +1171,7 @@ Imports System.ComponentModel
         End Set
     End Property
 
-    <CategoryAttribute("Row View"), Browsable(True), Description("Specifies the height of each row."), DefaultValue(CType(20, Integer))> Public Property RowHeight() As Integer
+    <CategoryAttribute("Row View"), Browsable(True), Description("Specifies the height of each row."), DefaultValue(20)> Public Property RowHeight() As Integer
         Get
             Return mRowHeight
         End Get
@@ -1261,7 +1261,7 @@ Imports System.ComponentModel
         End Set
     End Property
 
-    <CategoryAttribute("Row View"), Browsable(True), Description("Determines if the row panel of this control will receive Drag-Drop notifications."), DefaultValue(CType(False, Boolean))> Public Property RowAllowDrop() As Boolean
+    <CategoryAttribute("Row View"), Browsable(True), Description("Determines if the row panel of this control will receive Drag-Drop notifications."), DefaultValue(False)> Public Property RowAllowDrop() As Boolean
         Get
             Return Me.RowView.AllowDrop
         End Get
@@ -1348,7 +1348,7 @@ Imports System.ComponentModel
 
     <CategoryAttribute("Item View"), Browsable(True), Description("Sets or returns the item view's scroll position."), DefaultValue(GetType(Drawing.Point), "0,0")> Public Property ItemScrollPosition() As Point
         Get
-            Return New Point(-ItemViewPort.AutoScrollPosition.X, 0 - ItemViewPort.AutoScrollPosition.Y)
+            Return New Point(-ItemViewPort.AutoScrollPosition.X, -ItemViewPort.AutoScrollPosition.Y)
         End Get
         Set(ByVal Val As Point)
             ' The WinForms setter takes positive offsets, while the getter above negates the
@@ -1472,7 +1472,7 @@ Imports System.ComponentModel
         End Set
     End Property
 
-    <CategoryAttribute("Item View"), Browsable(True), Description("Determines if the item panel of this control will receive Drag-Drop notifications."), DefaultValue(CType(False, Boolean))> Public Property ItemAllowDrop() As Boolean
+    <CategoryAttribute("Item View"), Browsable(True), Description("Determines if the item panel of this control will receive Drag-Drop notifications."), DefaultValue(False)> Public Property ItemAllowDrop() As Boolean
         Get
             Return Me.ItemView.AllowDrop
         End Get
@@ -1535,8 +1535,8 @@ Imports System.ComponentModel
         With Me
 
             'compute the item view's starting and ending times
-            .mItemViewStartTime = PreciseDateAdd(mDateInterval, CDbl(-ItemViewPort.AutoScrollPosition.X / mIntervalWidth), mStartTime)
-            mItemViewEndTime = PreciseDateAdd(mDateInterval, CDbl(ItemViewPort.Width / mIntervalWidth), mItemViewStartTime)
+            mItemViewStartTime = PreciseDateAdd(mDateInterval, -ItemViewPort.AutoScrollPosition.X / mIntervalWidth, mStartTime)
+            mItemViewEndTime = PreciseDateAdd(mDateInterval, ItemViewPort.Width / mIntervalWidth, mItemViewStartTime)
 
             'clear the timebar
             g.Clear(mTimeBarBackColor)
@@ -1546,8 +1546,8 @@ Imports System.ComponentModel
             ToolTip1.SetToolTip(lblStart, mStartTime.ToString(mToolTipTimeFormat))
 
             'draw caption at each interval
-            iStartInterval = CType(Math.Floor(CDbl(-ItemViewPort.AutoScrollPosition.X / mIntervalWidth)), Integer)
-            iEndInterval = CType(iStartInterval + Math.Ceiling(CDbl(ItemViewPort.Width / mIntervalWidth)) + 1, Integer)
+            iStartInterval = CType(Math.Floor(-ItemViewPort.AutoScrollPosition.X / mIntervalWidth), Integer)
+            iEndInterval = CType(iStartInterval + Math.Ceiling(ItemViewPort.Width / mIntervalWidth) + 1, Integer)
             For iC = iStartInterval To iEndInterval
                 ' X of interval iC relative to the visible area. Example: first X 100, iC 2,
                 ' scroll -250 gives 100 + 200 - 250 = 50, captioned with the first interval time
@@ -1670,7 +1670,6 @@ Imports System.ComponentModel
                     ' Weeks use WeekOfYear, which the date calculations treat as a fixed 604,800
                     ' seconds, starting on Sunday.
                     mDateInterval = DateInterval.WeekOfYear
-                    mToolTipTimeFormat = "MM/dd/yyyy hh:mm"
                     mToolTipTimeFormat = "MM/dd/yy hh:mm"
                     mTimeFormat = "MM/dd"
                     mIntervalTimeFormat = "MM/dd"
@@ -1703,7 +1702,7 @@ Imports System.ComponentModel
         End Set
     End Property
 
-    <CategoryAttribute("Horizontal Time Bar"), Browsable(True), Description("Specifies the distance between tick marks."), DefaultValue(CType(25, Integer))> Public Property IntervalTickWidth() As Integer
+    <CategoryAttribute("Horizontal Time Bar"), Browsable(True), Description("Specifies the distance between tick marks."), DefaultValue(25)> Public Property IntervalTickWidth() As Integer
         Get
             Return mIntervalTickWidth
         End Get
@@ -1711,7 +1710,7 @@ Imports System.ComponentModel
             ' Values below 5 are refused with a message box and the old width is kept.
             If Val >= 5 Then
                 mIntervalTickWidth = Val
-                mIntervalWidth = CType(mIntervalTicks * mIntervalTickWidth, Integer)
+                mIntervalWidth = mIntervalTicks * mIntervalTickWidth
                 If mInitialized Then
                     UpdateViewWidth()
                     UpdateFirstInterval()
@@ -1724,7 +1723,7 @@ Imports System.ComponentModel
         End Set
     End Property
 
-    <CategoryAttribute("Horizontal Time Bar"), Browsable(True), Description("Specifies the number of tick marks per time interval."), DefaultValue(CType(4, Integer))> Public Property IntervalTicks() As Integer
+    <CategoryAttribute("Horizontal Time Bar"), Browsable(True), Description("Specifies the number of tick marks per time interval."), DefaultValue(4)> Public Property IntervalTicks() As Integer
         Get
             Return mIntervalTicks
         End Get
@@ -1831,7 +1830,7 @@ Imports System.ComponentModel
         Dim days As Double
         Dim month, day, seconds As Int32
 
-        Select Case interval
+        Select Case Interval
             Case DateInterval.Second
                 PreciseDateAdd = DateAdd(DateInterval.Second, Number, DateValue)
 
