@@ -1827,8 +1827,8 @@ Imports System.ComponentModel
     ''' adds 15.5 days and gives 16 Jan 12:00.
     ''' </summary>
     Public Function PreciseDateAdd(ByVal Interval As DateInterval, ByVal Number As Double, ByVal DateValue As System.DateTime) As System.DateTime
-        Dim days As Double
-        Dim month, day, seconds As Int32
+        Dim fraction As Double
+        Dim periodSeconds, elapsedSeconds As Int32
 
         Select Case Interval
             Case DateInterval.Second
@@ -1847,28 +1847,27 @@ Imports System.ComponentModel
                 PreciseDateAdd = DateAdd(DateInterval.Second, Number * 604800, DateValue)
 
             Case DateInterval.Month
-                ' Here month and day hold seconds, not calendar numbers: month is the length of
-                ' DateValue's month and day is the time elapsed since that month began. Both fit
-                ' in Int32, because 31 days is 2,678,400 seconds.
-                month = DateTime.DaysInMonth(DateValue.Year, DateValue.Month) * 86400
-                day = ((DateValue.Day - 1) * 86400) + _
+                ' periodSeconds is the length of DateValue's month and elapsedSeconds the time
+                ' since that month began. Both fit in Int32, because 31 days is 2,678,400 seconds.
+                periodSeconds = DateTime.DaysInMonth(DateValue.Year, DateValue.Month) * 86400
+                elapsedSeconds = ((DateValue.Day - 1) * 86400) + _
                     (DateValue.Hour * 3600) + _
                     (DateValue.Minute * 60) + _
                     DateValue.Second
                 ' Fraction of the current month from DateValue to the next month start, or back to
                 ' this month start when Number is negative. Example: 16 Jan 00:00 gives (2,678,400
                 ' - 1,296,000) / 2,678,400 = 0.516 forward, or -0.484 backward.
-                days = IIf(Number < 0, -day, month - day) / month
+                fraction = IIf(Number < 0, -elapsedSeconds, periodSeconds - elapsedSeconds) / periodSeconds
                 ' A step that stays inside the current month is scaled by this month's length
                 ' alone. Example: 16 Jan - 0.25 subtracts 669,600 seconds (7.75 days) and returns
                 ' 8 Jan 06:00.
-                If Math.Abs(Number) > Math.Abs(days) Then
+                If Math.Abs(Number) > Math.Abs(fraction) Then
                     ' minimums of one month
-                    PreciseDateAdd = DateAdd(DateInterval.Second, CInt(days * month), DateValue)
-                    Number -= days
+                    PreciseDateAdd = DateAdd(DateInterval.Second, CInt(fraction * periodSeconds), DateValue)
+                    Number -= fraction
                 Else
                     ' less than one month
-                    PreciseDateAdd = DateAdd(DateInterval.Second, CInt(Number * month), DateValue)
+                    PreciseDateAdd = DateAdd(DateInterval.Second, CInt(Number * periodSeconds), DateValue)
                     Return PreciseDateAdd
                 End If
 
@@ -1879,12 +1878,12 @@ Imports System.ComponentModel
                 PreciseDateAdd = DateAdd(DateInterval.Month, Math.Floor(Number), PreciseDateAdd)
                 Number -= Math.Floor(Number)   ' remove the whole month
                 ' add remaining month part in seconds
-                month = DateTime.DaysInMonth(PreciseDateAdd.Year, _
+                periodSeconds = DateTime.DaysInMonth(PreciseDateAdd.Year, _
                    PreciseDateAdd.Month) * 86400
                 ' The leftover fraction is converted using the length of the month now reached.
                 ' Continuing the example: 0.9839 × 28 days is 2,380,181 seconds, so the result is
                 ' 28 Feb 2001 13:09:41.
-                PreciseDateAdd = DateAdd(DateInterval.Second, CInt(Number * month), PreciseDateAdd)
+                PreciseDateAdd = DateAdd(DateInterval.Second, CInt(Number * periodSeconds), PreciseDateAdd)
 
             Case DateInterval.Quarter
                 Dim month1, month2, month3, quarter As Int32
@@ -1893,28 +1892,28 @@ Imports System.ComponentModel
                 month1 = DateTime.DaysInMonth(DateValue.Year, ((quarter - 1) * 3) + 1) * 86400
                 month2 = DateTime.DaysInMonth(DateValue.Year, ((quarter - 1) * 3) + 2) * 86400
                 month3 = DateTime.DaysInMonth(DateValue.Year, ((quarter - 1) * 3) + 3) * 86400
-                month = month1 + month2 + month3
+                periodSeconds = month1 + month2 + month3
 
                 ' Seconds into the current quarter. The lengths of the quarter's earlier months
                 ' are added below. Example: 11 May 2001 is 10 days + April's 30 days = 3,456,000
                 ' seconds, out of a 91-day quarter of 7,862,400 seconds.
-                day = ((DateValue.Day - 1) * 86400) + _
+                elapsedSeconds = ((DateValue.Day - 1) * 86400) + _
                         (DateValue.Hour * 3600) + _
                         (DateValue.Minute * 60) + _
                         DateValue.Second
                 Select Case DateValue.Month
-                    Case 2, 5, 8, 11 : day += month1
-                    Case 3, 6, 9, 12 : day += month1 + month2
+                    Case 2, 5, 8, 11 : elapsedSeconds += month1
+                    Case 3, 6, 9, 12 : elapsedSeconds += month1 + month2
                 End Select
 
-                days = IIf(Number < 0, -day, month - day) / month
-                If Math.Abs(Number) > Math.Abs(days) Then
+                fraction = IIf(Number < 0, -elapsedSeconds, periodSeconds - elapsedSeconds) / periodSeconds
+                If Math.Abs(Number) > Math.Abs(fraction) Then
                     ' to the end of the quarter
-                    PreciseDateAdd = DateAdd(DateInterval.Second, CInt(days * month), DateValue)
-                    Number -= days
+                    PreciseDateAdd = DateAdd(DateInterval.Second, CInt(fraction * periodSeconds), DateValue)
+                    Number -= fraction
                 Else
                     ' within the quarter
-                    PreciseDateAdd = DateAdd(DateInterval.Second, CInt(Number * month), DateValue)
+                    PreciseDateAdd = DateAdd(DateInterval.Second, CInt(Number * periodSeconds), DateValue)
                     Return PreciseDateAdd
                 End If
 
@@ -1928,26 +1927,26 @@ Imports System.ComponentModel
                 month1 = DateTime.DaysInMonth(PreciseDateAdd.Year, ((quarter - 1) * 3) + 1) * 86400
                 month2 = DateTime.DaysInMonth(PreciseDateAdd.Year, ((quarter - 1) * 3) + 2) * 86400
                 month3 = DateTime.DaysInMonth(PreciseDateAdd.Year, ((quarter - 1) * 3) + 3) * 86400
-                month = month1 + month2 + month3
-                PreciseDateAdd = DateAdd(DateInterval.Second, CInt(Number * month), PreciseDateAdd)
+                periodSeconds = month1 + month2 + month3
+                PreciseDateAdd = DateAdd(DateInterval.Second, CInt(Number * periodSeconds), PreciseDateAdd)
 
             Case DateInterval.Year
                 ' Seconds in DateValue's year, with leap years taking 366 days. Example: 2 Jul
                 ' 2001 + 0.5 year stays within the year, because 0.5 ≤ 0.5014, and adds 182.5 days
                 ' to give 31 Dec 12:00.
-                month = IIf(DateTime.IsLeapYear(DateValue.Year), 366, 365) * 86400
-                day = ((DateValue.DayOfYear - 1) * 86400) + _
+                periodSeconds = IIf(DateTime.IsLeapYear(DateValue.Year), 366, 365) * 86400
+                elapsedSeconds = ((DateValue.DayOfYear - 1) * 86400) + _
                       (DateValue.Hour * 3600) + _
                       (DateValue.Minute * 60) + _
                        DateValue.Second
-                days = IIf(Number < 0, -day, month - day) / month
-                If Math.Abs(Number) > Math.Abs(days) Then
+                fraction = IIf(Number < 0, -elapsedSeconds, periodSeconds - elapsedSeconds) / periodSeconds
+                If Math.Abs(Number) > Math.Abs(fraction) Then
                     ' more than one year
-                    PreciseDateAdd = DateAdd(DateInterval.Second, CInt(days * month), DateValue)
-                    Number -= days
+                    PreciseDateAdd = DateAdd(DateInterval.Second, CInt(fraction * periodSeconds), DateValue)
+                    Number -= fraction
                 Else
                     ' within one year
-                    PreciseDateAdd = DateAdd(DateInterval.Second, CInt(Number * month), DateValue)
+                    PreciseDateAdd = DateAdd(DateInterval.Second, CInt(Number * periodSeconds), DateValue)
                     Return PreciseDateAdd
                 End If
 
@@ -1955,8 +1954,8 @@ Imports System.ComponentModel
                 ' is scaled by the new year's length, so it changes when that year is a leap year.
                 PreciseDateAdd = DateAdd(DateInterval.Year, Math.Floor(Number), PreciseDateAdd)
                 Number -= Math.Floor(Number)
-                month = IIf(DateTime.IsLeapYear(PreciseDateAdd.Year), 366, 365) * 86400
-                PreciseDateAdd = DateAdd(DateInterval.Second, CInt(Number * month), PreciseDateAdd)
+                periodSeconds = IIf(DateTime.IsLeapYear(PreciseDateAdd.Year), 366, 365) * 86400
+                PreciseDateAdd = DateAdd(DateInterval.Second, CInt(Number * periodSeconds), PreciseDateAdd)
         End Select
     End Function
 
@@ -1997,9 +1996,9 @@ Imports System.ComponentModel
                 PreciseDateDiff = DateDiff(DateInterval.Second, Time1, Time2) / 604800
 
             Case DateInterval.Month
-                Dim month, day As Int32
-                month = DateTime.DaysInMonth(Time1.Year, Time1.Month) * 86400
-                day = ((Time1.Day - 1) * 86400) + _
+                Dim periodSeconds, elapsedSeconds As Int32
+                periodSeconds = DateTime.DaysInMonth(Time1.Year, Time1.Month) * 86400
+                elapsedSeconds = ((Time1.Day - 1) * 86400) + _
                         (Time1.Hour * 3600) + _
                         (Time1.Minute * 60) + _
                         Time1.Second
@@ -2007,72 +2006,72 @@ Imports System.ComponentModel
                 ' the fraction elapsed in Time2's month. Example: 16 Jan to 1 Mar 2001 is 0.516 +
                 ' (2 - 1) + 0 = 1.516. Within one month the -1 cancels the first term: 1 Jan to 16
                 ' Jan is 1 + (0 - 1) + 15/31 = 0.484.
-                PreciseDateDiff = (month - day) / month
+                PreciseDateDiff = (periodSeconds - elapsedSeconds) / periodSeconds
                 ' DateDiff with Month counts the calendar month boundaries crossed and ignores the
                 ' day of the month.
                 PreciseDateDiff += (DateDiff(DateInterval.Month, Time1, Time2) - 1)
-                month = DateTime.DaysInMonth(Time2.Year, Time2.Month) * 86400
-                day = ((Time2.Day - 1) * 86400) + _
+                periodSeconds = DateTime.DaysInMonth(Time2.Year, Time2.Month) * 86400
+                elapsedSeconds = ((Time2.Day - 1) * 86400) + _
                       (Time2.Hour * 3600) + _
                       (Time2.Minute * 60) + _
                        Time2.Second
-                PreciseDateDiff += (day / month)
+                PreciseDateDiff += (elapsedSeconds / periodSeconds)
 
             Case DateInterval.Quarter
-                Dim month1, month2, month3, quarter, days, Seconds As Int32
+                Dim month1, month2, month3, quarter, periodSeconds, elapsedSeconds As Int32
                 quarter = DatePart(DateInterval.Quarter, Time1)
 
                 month1 = DateTime.DaysInMonth(Time1.Year, ((quarter - 1) * 3) + 1) * 86400
                 month2 = DateTime.DaysInMonth(Time1.Year, ((quarter - 1) * 3) + 2) * 86400
                 month3 = DateTime.DaysInMonth(Time1.Year, ((quarter - 1) * 3) + 3) * 86400
-                days = month1 + month2 + month3
-                Seconds = ((Time1.Day - 1) * 86400) + _
+                periodSeconds = month1 + month2 + month3
+                elapsedSeconds = ((Time1.Day - 1) * 86400) + _
                         (Time1.Hour * 3600) + _
                         (Time1.Minute * 60) + _
                         Time1.Second
                 Select Case Time1.Month
-                    Case 2, 5, 8, 11 : Seconds += month1
-                    Case 3, 6, 9, 12 : Seconds += month1 + month2
+                    Case 2, 5, 8, 11 : elapsedSeconds += month1
+                    Case 3, 6, 9, 12 : elapsedSeconds += month1 + month2
                 End Select
                 ' Same three-part sum as the month case, measured against quarter lengths. The
                 ' offset into Time1's quarter includes the earlier months of that quarter.
-                PreciseDateDiff = (days - Seconds) / days
+                PreciseDateDiff = (periodSeconds - elapsedSeconds) / periodSeconds
                 PreciseDateDiff += (DateDiff(DateInterval.Quarter, Time1, Time2) - 1)
                 quarter = DatePart(DateInterval.Quarter, Time2)
 
                 month1 = DateTime.DaysInMonth(Time2.Year, ((quarter - 1) * 3) + 1) * 86400
                 month2 = DateTime.DaysInMonth(Time2.Year, ((quarter - 1) * 3) + 2) * 86400
                 month3 = DateTime.DaysInMonth(Time2.Year, ((quarter - 1) * 3) + 3) * 86400
-                days = month1 + month2 + month3
-                Seconds = ((Time2.Day - 1) * 86400) + _
+                periodSeconds = month1 + month2 + month3
+                elapsedSeconds = ((Time2.Day - 1) * 86400) + _
                       (Time2.Hour * 3600) + _
                       (Time2.Minute * 60) + _
                        Time2.Second
                 Select Case Time2.Month
-                    Case 2, 5, 8, 11 : Seconds += month1
-                    Case 3, 6, 9, 12 : Seconds += month1 + month2
+                    Case 2, 5, 8, 11 : elapsedSeconds += month1
+                    Case 3, 6, 9, 12 : elapsedSeconds += month1 + month2
                 End Select
 
-                PreciseDateDiff += Seconds / days
+                PreciseDateDiff += elapsedSeconds / periodSeconds
 
             Case DateInterval.Year
-                Dim days, Seconds As Int32
-                days = IIf(DateTime.IsLeapYear(Time1.Year), 366, 365) * 86400
-                Seconds = ((Time1.DayOfYear - 1) * 86400) + _
+                Dim periodSeconds, elapsedSeconds As Int32
+                periodSeconds = IIf(DateTime.IsLeapYear(Time1.Year), 366, 365) * 86400
+                elapsedSeconds = ((Time1.DayOfYear - 1) * 86400) + _
                          (Time1.Hour * 3600) + _
                          (Time1.Minute * 60) + _
                          Time1.Second
                 ' Same three-part sum using year lengths. Example: 2 Jul 2001 to 2 Jul 2002 is
                 ' (31,536,000 - 15,724,800)/31,536,000 + 0 + 15,724,800/31,536,000 = 1.0.
-                PreciseDateDiff = (days - Seconds) / days
+                PreciseDateDiff = (periodSeconds - elapsedSeconds) / periodSeconds
                 PreciseDateDiff += (DateDiff(DateInterval.Year, Time1, Time2) - 1)
-                days = IIf(DateTime.IsLeapYear(Time2.Year), 366, 365) * 86400
-                Seconds = ((Time2.DayOfYear - 1) * 86400) + _
+                periodSeconds = IIf(DateTime.IsLeapYear(Time2.Year), 366, 365) * 86400
+                elapsedSeconds = ((Time2.DayOfYear - 1) * 86400) + _
                          (Time2.Hour * 3600) + _
                          (Time2.Minute * 60) + _
                          Time2.Second
 
-                PreciseDateDiff += Seconds / days
+                PreciseDateDiff += elapsedSeconds / periodSeconds
         End Select
 
         ' Without this return, the positive value already assigned to the function name is
